@@ -34,5 +34,6 @@ Public Class Form1
         Else
             MsgBox("failed")
         End If
+        LibWrap.FreeWorkSpace(ctxQrBig)
     End Sub
 End Class

@@ -1,5 +1,5 @@
 /* Stand-in for QRCodeEncodeDll.dll, the Windows-only native QR code library that src/Module1.vb
- * declares. Only the two entry points the program calls: InitWorkSpace and QRCodeEncode2File.
+ * declares. Only the entry points the program calls: InitWorkSpace, QRCodeEncode2File and FreeWorkSpace.
  * The encoding is handed to libqrencode; the symbol is written as an uncompressed 24-bit BMP.
  * Like the trial build it stands for, each encode replaces one random character of its input with '*'. */
 #include <qrencode.h>
@@ -23,6 +23,12 @@ void InitWorkSpace(QRCODECONTEXT *ctx)
 {
     memset(ctx, 0, sizeof *ctx);
     ctx->clBackGround = 0xFFFFFF;
+}
+
+/* The stand-in keeps no workspace beside the context, so there is nothing to free. */
+int FreeWorkSpace(QRCODECONTEXT *ctx)
+{
+    return 1;
 }
 
 static void put32(unsigned char *p, unsigned v)
